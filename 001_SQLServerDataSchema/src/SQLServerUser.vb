@@ -24,11 +24,11 @@ Public Class SQLServerUser
         Get
             Dim Result As String
             ' For _Name "sales", the result is "sp_adduser 'sales'" then NewLine then
-            ' CommandTerminator. No NewLine follows the terminator, so callers joining several
-            ' users must add their own separator.
+            ' CommandTerminator then NewLine, so several users join one batch to a line.
             Result = "sp_adduser '" & _Name & "'"
             Result &= SQLServerDataSchemaMain.NewLine
             Result &= SQLServerDataSchemaMain.CommandTerminator
+            Result &= SQLServerDataSchemaMain.NewLine
             Return Result
         End Get
     End Property
@@ -153,10 +153,11 @@ Public Class SQLServerUserGroup
         Get
             Dim Result As String
             ' For _Name "sales", the result is "sp_addgroup 'sales'" then NewLine then
-            ' CommandTerminator, with no trailing NewLine.
+            ' CommandTerminator then NewLine.
             Result = "sp_addgroup '" & _Name & "'"
             Result &= SQLServerDataSchemaMain.NewLine
             Result &= SQLServerDataSchemaMain.CommandTerminator
+            Result &= SQLServerDataSchemaMain.NewLine
             Return Result
         End Get
     End Property
