@@ -666,7 +666,7 @@ Public Class Wizard
         If Page < 1 Or Page > Pages.Count Then Throw New ArgumentException("Page out of range.")
 
         ' Only the current or an earlier page is allowed. No navigation events are raised.
-        If Page - 1 < intSelectedPage Then Throw New ArgumentException("You can only jump to a page previous to the current page.")
+        If Page - 1 > intSelectedPage Then Throw New ArgumentException("You can only jump to a page previous to the current page.")
 
         intSelectedPage = Page - 1
 
