@@ -14,6 +14,9 @@ Module DataAssemblyBuildWizardmain
 
        <STAThread()> _
        Sub Main()
+           AddHandler AppDomain.CurrentDomain.AssemblyLoad, AddressOf MyAssemblyLoadEventHandler
+           AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf MyAssemblyResolveEventHandler
+           AddHandler AppDomain.CurrentDomain.TypeResolve, AddressOf MyTypeResolver
            Dim fi As IO.FileInfo
      ' The relative path resolves against the current working directory, not the executable's
      ' folder.

@@ -381,6 +381,24 @@ Public Class Form_dbAssWiz
 
     End Sub
 
+    Private Sub MenuItem_SelectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem_SelectAll.Click
+        CheckAll(TreeView_DBItems.Nodes, True)
+    End Sub
+
+    Private Sub MenuItem_UnselectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem_UnselectAll.Click
+        CheckAll(TreeView_DBItems.Nodes, False)
+    End Sub
+
+    ''' <summary>
+    ''' Ticks or unticks the nodes and every node below them.
+    ''' </summary>
+    Private Sub CheckAll(ByVal Nodes As TreeNodeCollection, ByVal Checked As Boolean)
+        For Each tn As TreeNode In Nodes
+            tn.Checked = Checked
+            CheckAll(tn.Nodes, Checked)
+        Next
+    End Sub
+
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
     End Sub
 
