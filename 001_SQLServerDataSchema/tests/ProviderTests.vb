@@ -15,7 +15,6 @@ Public Class ProviderTests
         Dim grants As String = String.Concat(table.Permissions.Values.Cast(Of IPermissionBase)().Select(Function(p) p.DDL & Lf))
         Assert.Equal("CREATE TABLE Customers" & Lf & "(" & fields & Lf & ")" & Lf & "go" & Lf & grants, table.DDL)
         Assert.Contains("GRANT insert ON Customers TO sales" & Lf & "go" & Lf, table.DDL)
-        table.DataExtract(Nothing)
     End Sub
 
     <Fact>

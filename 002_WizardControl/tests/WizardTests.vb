@@ -13,14 +13,10 @@ Public Class WizardTests
     Private WithEvents Wizard As New Wizard
     Private ReadOnly Page() As WizardPage = {New WizardPage, New WizardPage, New WizardPage}
     Private Finished, Cancelled As Integer
-    Private Validate As Action(Of WizardPageValidateEventArgs) = Sub(e)
-                                                                   End Sub
-    Private BeforeDisplay As Action(Of WizardPageDisplayedEventArgs) = Sub(e)
-                                                                       End Sub
-    Private AfterDisplay As Action(Of WizardPageEventArgs) = Sub(e)
-                                                             End Sub
-    Private Summary As Action(Of WizardPageSummaryEventArgs) = Sub(e)
-                                                               End Sub
+    Private Validate As Action(Of WizardPageValidateEventArgs)
+    Private BeforeDisplay As Action(Of WizardPageDisplayedEventArgs)
+    Private AfterDisplay As Action(Of WizardPageEventArgs)
+    Private Summary As Action(Of WizardPageSummaryEventArgs)
 
     Public Sub New()
         Wizard.Controls.AddRange(Page)
@@ -35,16 +31,16 @@ Public Class WizardTests
     End Sub
 
     Private Sub Wizard_ValidatePage(ByVal sender As Object, ByVal e As WizardPageValidateEventArgs) Handles Wizard.ValidatePage
-        Validate(e)
+        Validate?.Invoke(e)
     End Sub
     Private Sub Wizard_BeforePageDisplayed(ByVal sender As Object, ByVal e As WizardPageDisplayedEventArgs) Handles Wizard.BeforePageDisplayed
-        BeforeDisplay(e)
+        BeforeDisplay?.Invoke(e)
     End Sub
     Private Sub Wizard_AfterPageDisplayed(ByVal sender As Object, ByVal e As WizardPageEventArgs) Handles Wizard.AfterPageDisplayed
-        AfterDisplay(e)
+        AfterDisplay?.Invoke(e)
     End Sub
     Private Sub Wizard_BeforeSummaryPageDisplayed(ByVal sender As Object, ByVal e As WizardPageSummaryEventArgs) Handles Wizard.BeforeSummaryPageDisplayed
-        Summary(e)
+        Summary?.Invoke(e)
     End Sub
     Private Sub Wizard_Finished(ByVal sender As Object, ByVal e As EventArgs) Handles Wizard.Finished
         Finished += 1

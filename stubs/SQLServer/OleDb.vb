@@ -42,9 +42,10 @@ Namespace Global.System.Data.OleDb
             If String.IsNullOrEmpty(folder) Then
                 folder = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".sqlserver-standin")
             End If
-            Dim database As String = IO.Path.Combine(folder, CStr(settings("Initial Catalog")) & ".db")
+            Dim catalog As String = CStr(settings("Initial Catalog"))
+            Dim database As String = IO.Path.Combine(folder, catalog & ".db")
             If Not IO.File.Exists(database) Then
-                Throw New InvalidOperationException("Cannot open database """ & CStr(settings("Initial Catalog")) & """ requested by the login.")
+                Throw New InvalidOperationException("Cannot open database """ & catalog & """ requested by the login.")
             End If
             Dim connection As New SqliteConnection("Data Source=" & database)
             connection.Open()
