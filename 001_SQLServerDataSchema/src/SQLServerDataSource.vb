@@ -112,7 +112,7 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
 
     ' This query filters by grantee rather than object and returns every object on which the
     ' named principal has a row in sysprotects.
-    Dim SQL As New String("select object_name(P.ID) AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
+    Dim SQL As New String("select isnull(object_name(P.ID), '') AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
                           "  and P.protecttype = V1.number " & _
                           " and V1.type = 'T' " & _
                           " and P.action = V2.number " & _
@@ -143,7 +143,7 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
     Dim dbCmd As System.Data.OleDb.OleDbCommand
     Dim dbRdr As System.Data.OleDb.OleDbDataReader
 
-    Dim SQL As New String("select object_name(P.ID) AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
+    Dim SQL As New String("select isnull(object_name(P.ID), '') AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
                           "  and P.protecttype = V1.number " & _
                           " and V1.type = 'T' " & _
                           " and P.action = V2.number " & _
@@ -345,8 +345,9 @@ Public Class SQLServerIndexes : Inherits IIndexCollection
     Dim dbRdr As System.Data.OleDb.OleDbDataReader
 
     dbCmd = dbConn.CreateCommand
-    ' INDID 0 is the row for a table's heap, not an index, so it is left out.
-    dbCmd.CommandText = "SELECT name, OBJECT_NAME(ID) FROM SYSINDEXES WHERE INDID > 0 "
+    ' INDID 0 is the row for a table's heap and INDID 255 the one for its text and image data,
+    ' and status bit 64 marks statistics; none of them is an index, so they are left out.
+    dbCmd.CommandText = "SELECT name, OBJECT_NAME(ID) FROM SYSINDEXES WHERE INDID > 0 AND INDID < 255 AND (STATUS & 64) = 0 "
     dbRdr = dbCmd.ExecuteReader
     While dbRdr.Read
       With dbRdr
@@ -406,14 +407,22 @@ Public Class SQLServerField : Inherits IFieldBase
       ' The type name is compared in lower case, so its stored case does not matter. Types not
       ' listed, such as int, get no size: "Id int NOT NULL ".
       Select Case DataType.ToLower
-        Case "char", "nchar", "nvarchar", "varbinary", "varchar"
+        Case "char", "varbinary", "varchar"
           ' Example: Name, varchar, length 50, nullable gives "Name varchar(50) NULL ".
           str += ("(" & _Datalength.ToString & ")")
 
-        Case "decimal", "decimaln", "float", "floatn", "numeric", "numericn"
+        Case "nchar", "nvarchar"
+          ' The length is in bytes, two to a character: nvarchar of length 100 gives nvarchar(50).
+          str += ("(" & (_Datalength \ 2).ToString & ")")
+
+        Case "decimal", "decimaln", "numeric", "numericn"
           ' Example: Price, decimal, precision 10, scale 2, not nullable gives "Price
           ' decimal(10,2) NOT NULL ".
           str += ("(" & _DataPrecision.ToString & "," & _Scale.ToString & ")")
+
+        Case "float", "floatn"
+          ' float takes its precision alone: float(53).
+          str += ("(" & _DataPrecision.ToString & ")")
 
       End Select
 
@@ -489,7 +498,7 @@ Public Class SQLServerFields : Inherits IFieldCollection
                           "  Scale = isnull(c.scale, 0) , " & _
                           " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
                           "  from syscolumns c, systypes t " & _
-                          "  where c.id = object_id('%1%') and c.xtype = t.xtype")
+                          "  where c.id = object_id('%1%') and c.xusertype = t.xusertype")
 
     SQL = SQL.Replace("%1%", Replace(Table.Name, "'", "''"))
     dbCmd = dbConn.CreateCommand
@@ -524,7 +533,7 @@ Public Class SQLServerFields : Inherits IFieldCollection
                           "  Scale = isnull(c.scale, 0) , " & _
                           " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
                           "  from syscolumns c, systypes t " & _
-                          "  where c.id = object_id('%1%') and c.xtype = t.xtype")
+                          "  where c.id = object_id('%1%') and c.xusertype = t.xusertype")
 
     SQL = SQL.Replace("%1%", Replace(View.Name, "'", "''"))
     dbCmd = dbConn.CreateCommand
@@ -587,7 +596,7 @@ Public Class SQLServerFields : Inherits IFieldCollection
                            "  Scale = isnull(c.scale, 0) , " & _
                            " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
                            "  from syscolumns c, systypes t " & _
-                           "  where c.id = object_id('%1%') and c.xtype = t.xtype " & _
+                           "  where c.id = object_id('%1%') and c.xusertype = t.xusertype " & _
                            "  and c.name = index_col('%1%', %2%, %3%) ")
 
     SQL2 = SQL2.Replace("%1%", Replace(Index.TableName, "'", "''"))

@@ -20,8 +20,9 @@ Public Class SQLServerStoredProcedure
     Public Overrides ReadOnly Property DDL() As String
         Get
             ' syscomments may hold the text in several rows. Ordering by colid rebuilds it in
-            ' sequence, with NewLine after each row.
-            Dim sSQL As String = "SELECT syscomments.TEXT FROM syscomments, SYSOBJECTS Where SYSOBJECTS.ID = SYSCOMMENTS.ID " & _
+            ' sequence, with NewLine after each row. An encrypted procedure's text is NULL, read
+            ' as an empty row.
+            Dim sSQL As String = "SELECT isnull(syscomments.TEXT, '') FROM syscomments, SYSOBJECTS Where SYSOBJECTS.ID = SYSCOMMENTS.ID " & _
                                                        " AND SYSOBJECTS.NAME = ? ORDER BY SYSCOMMENTS.COLID"
             If _dbConn.State <> ConnectionState.Open Then
                 _dbConn.Open()
@@ -33,17 +34,20 @@ Public Class SQLServerStoredProcedure
             ' directly, not DBName(_Name) as views do.
             oCommand.Parameters.AddWithValue("@name", _Name)
             Dim oDataReader As System.Data.OleDb.OleDbDataReader = oCommand.ExecuteReader
-            While oDataReader.Read
-                sb.Append(oDataReader.GetString(0))
+            Try
+                While oDataReader.Read
+                    sb.Append(oDataReader.GetString(0))
+                    sb.Append(SQLServerDataSchemaMain.NewLine)
+                End While
+                ' One terminator and NewLine close the whole procedure. With no matching rows,
+                ' only these two are returned.
+                sb.Append(SQLServerDataSchemaMain.CommandTerminator)
                 sb.Append(SQLServerDataSchemaMain.NewLine)
-            End While
-            ' One terminator and NewLine close the whole procedure. With no matching rows,
-            ' only these two are returned.
-            sb.Append(SQLServerDataSchemaMain.CommandTerminator)
-            sb.Append(SQLServerDataSchemaMain.NewLine)
-            oDataReader.Close()
-            ' Closes the connection even when the caller had it open.
-            _dbConn.Close()
+            Finally
+                oDataReader.Close()
+                ' Closes the connection even when the caller had it open.
+                _dbConn.Close()
+            End Try
             Return sb.ToString
         End Get
     End Property

@@ -37,8 +37,9 @@ Public Class SQLServerTrigger
             If _dbConn.State <> ConnectionState.Open Then
                 _dbConn.Open()
             End If
-            ' Chunks are joined in colid order, each followed by NewLine.
-            Dim sSQL As String = "SELECT syscomments.TEXT FROM syscomments, SYSOBJECTS Where SYSOBJECTS.ID = SYSCOMMENTS.ID " & _
+            ' Chunks are joined in colid order, each followed by NewLine; a NULL (encrypted) text
+            ' is read as an empty chunk.
+            Dim sSQL As String = "SELECT isnull(syscomments.TEXT, '') FROM syscomments, SYSOBJECTS Where SYSOBJECTS.ID = SYSCOMMENTS.ID " & _
                                                         " AND SYSOBJECTS.NAME = ? ORDER BY SYSCOMMENTS.COLID"
             Dim sb As New StringBuilder
             Dim oCommand As System.Data.OleDb.OleDbCommand = _dbConn.CreateCommand
@@ -46,12 +47,15 @@ Public Class SQLServerTrigger
             ' Bound by position to "?". Uses _Name directly, not DBName(_Name) as views do.
             oCommand.Parameters.AddWithValue("@name", _Name)
             Dim oDataReader As System.Data.OleDb.OleDbDataReader = oCommand.ExecuteReader
-            While oDataReader.Read
-                sb.Append(oDataReader.GetString(0))
-                sb.Append(SQLServerDataSchemaMain.NewLine)
-            End While
-            oDataReader.Close()
-            _dbConn.Close()
+            Try
+                While oDataReader.Read
+                    sb.Append(oDataReader.GetString(0))
+                    sb.Append(SQLServerDataSchemaMain.NewLine)
+                End While
+            Finally
+                oDataReader.Close()
+                _dbConn.Close()
+            End Try
             sb.Append(SQLServerDataSchemaMain.CommandTerminator)
             Return sb.ToString
         End Get

@@ -87,9 +87,10 @@ Public Class SQLServerUsers
             dbConn.Open()
         End If
         Dim oCommand As System.Data.OleDb.OleDbCommand = dbConn.CreateCommand
-        ' Rows with gid 0 go here. Rows with any other gid go to SQLServerUserGroups, so a
-        ' non-null gid places each sysusers row in exactly one of the two collections.
-        oCommand.CommandText = "select name from sysusers where gid = 0"
+        ' Rows with gid 0, and members of a group (their gid is the group's uid), go here. A
+        ' group's own row, whose uid is its gid, goes to SQLServerUserGroups, so each sysusers
+        ' row is in exactly one of the two collections.
+        oCommand.CommandText = "select name from sysusers where gid = 0 or uid <> gid"
         Dim oDataReader As System.Data.OleDb.OleDbDataReader = oCommand.ExecuteReader
         While oDataReader.Read
             With oDataReader
@@ -221,8 +222,8 @@ Public Class SQLServerUserGroups
             dbConn.Open()
         End If
         Dim oCommand As System.Data.OleDb.OleDbCommand = dbConn.CreateCommand
-        ' Complement of the gid = 0 query used for users.
-        oCommand.CommandText = "select name from sysusers where gid <> 0"
+        ' Complement of the query used for users: a group's own row has its uid as its gid.
+        oCommand.CommandText = "select name from sysusers where gid <> 0 and uid = gid"
         Dim oDataReader As System.Data.OleDb.OleDbDataReader = oCommand.ExecuteReader
         While oDataReader.Read
             With oDataReader

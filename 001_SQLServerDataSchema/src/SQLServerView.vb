@@ -49,8 +49,9 @@ Public Class SQLServerView
                 _dbConn.Open()
             End If
             ' syscomments may split one definition across several rows. Ordering by colid
-            ' joins them back in sequence, with NewLine appended after each row.
-            Dim sSQL As String = "SELECT syscomments.TEXT FROM syscomments, SYSOBJECTS Where SYSOBJECTS.ID = SYSCOMMENTS.ID " & _
+            ' joins them back in sequence, with NewLine appended after each row. An encrypted
+            ' view's text is NULL, read as an empty row.
+            Dim sSQL As String = "SELECT isnull(syscomments.TEXT, '') FROM syscomments, SYSOBJECTS Where SYSOBJECTS.ID = SYSCOMMENTS.ID " & _
                                                         " AND SYSOBJECTS.NAME = ? ORDER BY SYSCOMMENTS.COLID"
             Dim sb As New StringBuilder
             Dim oCommand As System.Data.OleDb.OleDbCommand = _dbConn.CreateCommand
@@ -60,16 +61,19 @@ Public Class SQLServerView
             ' DBName(_Name), not _Name itself.
             oCommand.Parameters.AddWithValue("@name", SQLServerDatasource.DBName(_Name))
             Dim oDataReader As System.Data.OleDb.OleDbDataReader = oCommand.ExecuteReader
-            While oDataReader.Read
-                sb.Append(oDataReader.GetString(0))
+            Try
+                While oDataReader.Read
+                    sb.Append(oDataReader.GetString(0))
+                    sb.Append(SQLServerDataSchemaMain.NewLine)
+                End While
+                ' The terminator follows all rows. A view with no syscomments rows yields only the
+                ' terminator and NewLine.
+                sb.Append(SQLServerDataSchemaMain.CommandTerminator)
                 sb.Append(SQLServerDataSchemaMain.NewLine)
-            End While
-            ' The terminator follows all rows. A view with no syscomments rows yields only the
-            ' terminator and NewLine.
-            sb.Append(SQLServerDataSchemaMain.CommandTerminator)
-            sb.Append(SQLServerDataSchemaMain.NewLine)
-            oDataReader.Close()
-            _dbConn.Close()
+            Finally
+                oDataReader.Close()
+                _dbConn.Close()
+            End Try
             Return sb.ToString
         End Get
     End Property

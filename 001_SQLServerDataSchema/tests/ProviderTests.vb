@@ -23,12 +23,15 @@ Public Class ProviderTests
         Assert.Equal({"Name", "Price"}, Keys(view.Fields))
         Assert.Equal({"CustomerOrders:select:bob"}, Keys(view.Permissions))
         Assert.Equal("CREATE VIEW CustomerOrders AS SELECT c.Name, d.Price FROM Customers c, [Order Details] d WHERE c.CustomerId = d.CustomerId" & Lf & "go" & Lf, view.DDL)
+        ' An encrypted view's text is NULL.
+        Assert.Equal(Lf & "go" & Lf, Provider().Views.Item("ProductList").DDL)
     End Sub
 
     <Fact>
     Public Sub StoredProceduresHoldTheirPermissionsAndTheWholeTextInOrder()
         Dim procs As IStoredProcedureCollection = Provider().StoredProcedures
-        Assert.Equal({"AddOrder", "GetCustomer"}, Keys(procs))
+        Assert.Equal({"AddOrder", "GetCustomer", "GetProducts"}, Keys(procs))
+        Assert.Equal(Lf & "go" & Lf, procs.Item("GetProducts").DDL)
         Assert.Equal({"GetCustomer:execute:alice", "GetCustomer:execute:sales"}, Keys(procs.Item("GetCustomer").Permissions))
         Assert.Equal("CREATE PROCEDURE AddOrder @OrderId int, @CustomerId int, @Price decimal(10,2) AS" & Lf &
                      "INSERT INTO [Order Details] (OrderId, CustomerId, Price) VALUES (@OrderId, @CustomerId, @Price)" & Lf & "go" & Lf, procs.Item("AddOrder").DDL)
@@ -44,22 +47,26 @@ Public Class ProviderTests
     <Fact>
     Public Sub UsersHoldTheirPermissionsAndAddUserEndingInALine()
         Dim users As IUserCollection = Provider().Users
-        Assert.Equal({"alice", "bob"}, Keys(users))
-        Assert.Equal({"Customers:select:alice", "GetCustomer:execute:alice"}, Keys(users.Item("alice").Permissions))
+        ' carol is a member of the group sales; a statement permission is on no object.
+        Assert.Equal({"alice", "bob", "carol"}, Keys(users))
+        Assert.Equal({":create table:alice", "Customers:select:alice", "GetCustomer:execute:alice"}, Keys(users.Item("alice").Permissions))
         Assert.Equal("GRANT execute ON GetCustomer TO alice" & Lf & "go", users.Item("alice").Permissions.Item("GetCustomer:execute:alice").DDL)
         Assert.Equal("sp_adduser 'alice'" & Lf & "go" & Lf, users.Item("alice").DDL)
     End Sub
 
     <Fact>
     Public Sub GroupsHoldTheirMembersPermissionsAndAddGroupEndingInALine()
-        Dim group As IUserGroupBase = Provider().UserGroups.Item("sales")
+        Dim groups As IUserGroupCollection = Provider().UserGroups
+        Assert.Equal({"sales"}, Keys(groups))
+        Dim group As IUserGroupBase = groups.Item("sales")
         Assert.Equal({"carol"}, Keys(group.Members))
-        Assert.Equal({"Customers:insert:sales", "Customers:select:sales", "GetCustomer:execute:sales", "[Order Details]:update:sales"}, Keys(group.Permissions))
+        Assert.Equal({":create view:sales", "Customers:insert:sales", "Customers:select:sales", "GetCustomer:execute:sales", "[Order Details]:update:sales"}, Keys(group.Permissions))
         Assert.Equal("sp_addgroup 'sales'" & Lf & "go" & Lf, group.DDL)
     End Sub
 
     <Fact>
     Public Sub IndexesHoldTheirKeyFieldsAndCreateIndex()
+        ' Statistics and the rows of heaps and of text data are not indexes.
         Dim indexes As IIndexCollection = Provider().Indexes
         Assert.Equal({"IX_OrderCustomer", "PK_Customers"}, Keys(indexes))
         Dim index As IIndexBase = indexes.Item("IX_OrderCustomer")
@@ -76,6 +83,12 @@ Public Class ProviderTests
         Assert.Equal("Price decimal(10,2) NOT NULL ", fields.Item("Price").DDL)
         Assert.Equal("Note varchar(100) NULL ", fields.Item("Note").DDL)
         Assert.Equal("Country char(2) NULL ", Provider().Tables.Item("Customers").Fields.Item("Country").DDL)
+        ' An nvarchar's length is in bytes; float takes its precision alone; sysname is a type of
+        ' its own, though its xtype is nvarchar's.
+        fields = Provider().Tables.Item("Products").Fields
+        Assert.Equal("Name nvarchar(50) NOT NULL ", fields.Item("Name").DDL)
+        Assert.Equal("Weight float(53) NULL ", fields.Item("Weight").DDL)
+        Assert.Equal("Buyer sysname NULL ", fields.Item("Buyer").DDL)
     End Sub
 
     <Fact>
