@@ -102,7 +102,7 @@ Public Class Wizard
         End Get
         Set(ByVal Value As String)
             _BackText = Value
-            If Not btnBack Is Nothing Then btnBack.Text = _BackText
+            If Not btnBack Is Nothing Then btnBack.Text = "< " & _BackText
         End Set
     End Property
 
@@ -383,6 +383,7 @@ Public Class Wizard
             e.Graphics.DrawString("< Back", Font, Brushes.Blue, btnBack.Bounds, sf)
             e.Graphics.DrawString("Next >", Font, Brushes.Blue, btnNext.Bounds, sf)
             Font.Dispose()
+            sf.Dispose()
         End If
 
         If intSelectedPage = -1 Or intSelectedPage = Me.Pages.Count Then
@@ -582,6 +583,7 @@ Public Class Wizard
 
         ' Moving to next page
         Dim PageDisplayedEventArgs As WizardPageDisplayedEventArgs
+        Dim PreviousPage As Integer = intSelectedPage
         ' The welcome page raises no ValidatePage; it always moves to index 0, or to the summary
         ' page when there are no pages.
         If intSelectedPage <> -1 Then
@@ -607,9 +609,9 @@ Public Class Wizard
             RaiseEvent BeforePageDisplayed(Me, PageDisplayedEventArgs)
 
             ' When the cancel property is set to true, stop the
-            ' navigation process
+            ' navigation process and stay on the page Next was clicked on
             If PageDisplayedEventArgs.Cancel Then
-                intSelectedPage -= 1
+                intSelectedPage = PreviousPage
                 Return
             End If
 
@@ -715,28 +717,31 @@ Public Class Wizard
 
         MyBase.OnHandleCreated(e)
 
-        btnBack = New Button
-        btnBack.Location = New Point(253, 328)
-        btnBack.Size = New System.Drawing.Size(75, 23)
-        btnBack.FlatStyle = FlatStyle.System
-        ' The "< " prefix is added only here, not stored in _BackText.
-        btnBack.Text = "< " & _BackText
+        ' The buttons are made once: a handle made again, after a style change, keeps them.
+        If btnBack Is Nothing Then
+            btnBack = New Button
+            btnBack.Location = New Point(253, 328)
+            btnBack.Size = New System.Drawing.Size(75, 23)
+            btnBack.FlatStyle = FlatStyle.System
+            ' The "< " prefix is added to the label, not stored in _BackText.
+            btnBack.Text = "< " & _BackText
 
-        btnNext = New Button
-        btnNext.Location = New Point(328, 328)
-        btnNext.Size = New System.Drawing.Size(75, 23)
-        btnNext.FlatStyle = FlatStyle.System
-        btnNext.Text = _NextText & " >"
+            btnNext = New Button
+            btnNext.Location = New Point(328, 328)
+            btnNext.Size = New System.Drawing.Size(75, 23)
+            btnNext.FlatStyle = FlatStyle.System
+            btnNext.Text = _NextText & " >"
 
-        btnCancel = New Button
-        btnCancel.Location = New Point(413, 328)
-        btnCancel.Size = New System.Drawing.Size(75, 23)
-        btnCancel.FlatStyle = FlatStyle.System
-        btnCancel.Text = _CancelText
+            btnCancel = New Button
+            btnCancel.Location = New Point(413, 328)
+            btnCancel.Size = New System.Drawing.Size(75, 23)
+            btnCancel.FlatStyle = FlatStyle.System
+            btnCancel.Text = _CancelText
 
-        If Not Me.DesignMode Then
-            ' Add the buttons
-            Me.Controls.AddRange(New Control() {btnBack, btnNext, btnCancel})
+            If Not Me.DesignMode Then
+                ' Add the buttons
+                Me.Controls.AddRange(New Control() {btnBack, btnNext, btnCancel})
+            End If
         End If
 
         ' Our Page property was assigned before this
@@ -809,6 +814,9 @@ Public Class Wizard
                         'Select the new page
                         Selection.Add(Pages.Item(intSelectedPage))
 
+                    ElseIf intSelectedPage = -1 Then
+                        ' With no pages the welcome page stands, as the wizard itself
+                        Selection.Add(Me)
                     Else
                         Selection.Add(Pages.Item(intSelectedPage))
                     End If

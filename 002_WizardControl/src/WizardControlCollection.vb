@@ -37,10 +37,10 @@ Friend Class WizardControlCollection
 
 	Public Overrides Sub Remove(ByVal Value As Control)
 
-		' Removing the control also drops it from Pages, keeping both lists in step.
+		' Removing a page also drops it from Pages, keeping both lists in step.
 		MyBase.Remove(Value)
 
-		If Wizard.Pages.Contains(CType(Value, WizardPage)) Then
+		If TypeOf Value Is WizardPage AndAlso Wizard.Pages.Contains(CType(Value, WizardPage)) Then
 
 			Wizard.Pages.Remove(CType(Value, WizardPage))
 

@@ -94,6 +94,11 @@ Public Class WizardTests
         Assert.Same(Page(0), Wizard.CurrentPage)
         Assert.False(Wizard.BackButton.Enabled)
         Assert.False(Wizard.NextButton.Enabled)
+        ' A cancel after ValidatePage sent Next further on stays on the page Next was clicked on.
+        Validate = Sub(e) e.NextPage = 3
+        BeforeDisplay = Sub(e) e.Cancel = True
+        Wizard.AdvancePage()
+        Assert.Same(Page(0), Wizard.CurrentPage)
     End Sub
 
     <Fact>
@@ -186,7 +191,7 @@ Public Class WizardTests
         Wizard.CancelText = "Stop"
         Wizard.FinishText = "Done"
         Wizard.NextText = "Forward"
-        Assert.Equal("Previous", Wizard.BackButton.Text)
+        Assert.Equal("< Previous", Wizard.BackButton.Text)
         Assert.Equal("Stop", Wizard.CancelButton.Text)
         Assert.Equal("Forward >", Wizard.NextButton.Text)
         ClickNext(4)
@@ -206,20 +211,28 @@ Public Class WizardTests
     End Sub
 
     <Fact>
-    Public Sub ControlsTakeWizardPagesOnly()
+    Public Sub ControlsTakeWizardPagesOnlyAndGiveUpAButton()
         Assert.Throws(Of ArgumentException)(Sub() Wizard.Controls.Add(New TextBox))
         Dim fourth As New WizardPage
         Wizard.Controls.Add(fourth)
         ClickNext(4)
         Assert.Same(fourth, Wizard.CurrentPage)
+        Wizard.Controls.Remove(Wizard.CancelButton)
+        Assert.DoesNotContain(Wizard.CancelButton, Wizard.Controls.Cast(Of Control)())
     End Sub
 
     <Fact>
-    Public Sub AtDesignTimeOnAddPageAddsAPageAndShowsIt()
+    Public Sub AtDesignTimeNextWithNoPagesKeepsTheWizardAndOnAddPageAddsAPage()
         Using surface As New DesignSurface(GetType(Form))
             Dim host As IDesignerHost = CType(surface.GetService(GetType(IDesignerHost)), IDesignerHost)
             Dim designed As Wizard = CType(host.CreateComponent(GetType(Wizard)), Wizard)
             CType(host.RootComponent, Form).Controls.Add(designed)
+            ' A click on the drawn Next button, made with the handle, and No to another page.
+            Assert.NotEqual(IntPtr.Zero, designed.Handle)
+            Dim click As New MouseEventArgs(MouseButtons.Left, 1, 365, 339, 0)
+            Assert.Equal({"Next Page"}, Answering(Sub() GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(designed, {click}),
+                                                  Function(box) DialogResult.No))
+            Assert.Same(designed, CType(host.GetService(GetType(ISelectionService)), ISelectionService).PrimarySelection)
             CType(host.GetDesigner(designed), WizardDesigner).OnAddPage(Nothing, Nothing)
             CType(host.GetDesigner(designed), WizardDesigner).OnAddPage(Nothing, Nothing)
             Dim added As WizardPage = designed.Pages.Item(1)
