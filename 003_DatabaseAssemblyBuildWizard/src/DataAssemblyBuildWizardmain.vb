@@ -31,9 +31,11 @@ Module DataAssemblyBuildWizardmain
                    ' file makes Deserialize throw SerializationException.
                    b1.Binder = New SettingsBinder
 
-                   Wizardsettings = DirectCast(b1.Deserialize(fs1), DataAssemblyBuildWizardSettings)
-
-                   fs1.Close()
+                   Try
+                       Wizardsettings = DirectCast(b1.Deserialize(fs1), DataAssemblyBuildWizardSettings)
+                   Finally
+                       fs1.Close()
+                   End Try
                End If
            End If
 

@@ -354,16 +354,16 @@ Public Class Form_dbAssWiz
                     e.Valid = False
                 End If
             Case WizardPage_DBItems.Name
-                Dim tn As TreeNode
-                ' Only top-level category nodes are inspected, and one ticked node is enough. With
-                ' an empty tree the loop never runs and e.Valid keeps whatever value it arrived
-                ' with.
+                Dim tn, item As TreeNode
+                ' The objects under each category are inspected, as only ticked objects are
+                ' written, and one ticked object is enough. With an empty tree the loop never runs
+                ' and e.Valid keeps whatever value it arrived with.
                 For Each tn In TreeView_DBItems.Nodes
                     e.Valid = False
-                    If tn.Checked Then
-                        e.Valid = True
-                        Exit For
-                    End If
+                    For Each item In tn.Nodes
+                        If item.Checked Then e.Valid = True
+                    Next
+                    If e.Valid Then Exit For
                 Next
 
             ' Only the containing directory must exist; the file itself may be new. For example,

@@ -70,13 +70,13 @@ Public Class WizardFormTests
         Assert.Equal({"Fields", "Permissions", "Reference Data"}, Texts(Node("Tables", "[Order Details]").Nodes))
         Assert.Contains("Price decimal(10,2) NOT NULL ", Texts(Node("Tables", "[Order Details]", "Fields").Nodes))
         Assert.Equal({"execute:AddOrder:carol"}, Texts(Node("Stored Procedures", "AddOrder", "Permissions").Nodes))
-        Assert.Equal({"execute:GetCustomer:alice", "select:Customers:alice"}, Texts(Node("Users", "alice", "Permissions").Nodes))
+        Assert.Equal({"create table::alice", "execute:GetCustomer:alice", "select:Customers:alice"}, Texts(Node("Users", "alice", "Permissions").Nodes))
         Assert.Contains("update:[Order Details]:sales", Texts(Node("User Groups", "sales", "Permissions").Nodes))
         Assert.Equal({"Fields", "Permissions"}, Texts(Node("Views", "CustomerOrders").Nodes))
     End Sub
 
     <Fact>
-    Public Sub NextIsRefusedWithoutASourceATickedCategoryOrAnExistingTargetFolder()
+    Public Sub NextIsRefusedWithoutASourceATickedObjectOrAnExistingTargetFolder()
         ClickNext(2)
         Assert.Same(Form.WizardPage_DataSource, Form.Wizard_DBAssy.CurrentPage)
         Form.TextBox_ODBCConnection.Text = SampleDatabase.Connect
@@ -84,10 +84,11 @@ Public Class WizardFormTests
         Assert.Same(Form.WizardPage_DataSource, Form.Wizard_DBAssy.CurrentPage)
         Form.ComboBox_SchemaProvidors.SelectedItem = "SQL Server"
         ClickNext()
-        Node("Tables", "Customers").Checked = True
+        Node("Tables").Checked = True
         ClickNext()
         Assert.Same(Form.WizardPage_DBItems, Form.Wizard_DBAssy.CurrentPage)
-        Node("Tables").Checked = True
+        Node("Tables").Checked = False
+        Node("Tables", "Customers").Checked = True
         ClickNext()
         Form.TextBox_Output.Text = "/no/such/folder/build.sql"
         ClickNext()
@@ -100,7 +101,7 @@ Public Class WizardFormTests
     <Fact>
     Public Sub TheTargetButtonTakesTheSaveDialogsFileName()
         ChooseSample()
-        Node("Tables").Checked = True
+        Node("Tables", "Customers").Checked = True
         ClickNext(3)
         Dim titles() As String = Answering(Sub() Form.Button_SelectTarget.PerformClick(),
                                            Function(dialog)
