@@ -24,8 +24,7 @@ INSERT INTO syscolumns (id, colid, name, xtype, xusertype, length, prec, scale, 
     (107, 2, 'Name', 231, 231, 100, 50, NULL, 0),
     (107, 3, 'Weight', 62, 62, 8, 53, NULL, 8),
     (107, 4, 'Description', 99, 99, 16, 0, NULL, 8),
-    (107, 5, 'Buyer', 231, 256, 256, 128, NULL, 8),
-    (108, 1, 'Name', 231, 231, 100, 50, NULL, 0);
+    (107, 5, 'Buyer', 231, 256, 256, 128, NULL, 8);
 
 INSERT INTO syscomments (id, colid, text) VALUES
     (103, 1, 'CREATE VIEW CustomerOrders AS SELECT c.Name, d.Price FROM Customers c, [Order Details] d WHERE c.CustomerId = d.CustomerId'),
@@ -54,7 +53,7 @@ INSERT INTO sysprotects (id, uid, action, protecttype) VALUES
 INSERT INTO sysindexes (id, indid, name, keycnt, status) VALUES
     (101, 1, 'PK_Customers', 1, 18), (102, 0, 'Order Details', 0, 0), (102, 2, 'IX_OrderCustomer', 2, 2),
     (107, 0, 'Products', 0, 0), (107, 2, '_WA_Sys_Weight_0BC6C43E', 1, 64), (107, 255, 'tProducts', 0, 0);
-INSERT INTO sysindexkeys (id, indid, colid, keyno) VALUES (101, 1, 1, 1), (102, 2, 1, 1), (102, 2, 2, 2), (107, 2, 3, 1);
+INSERT INTO sysindexkeys (id, indid, colid, keyno) VALUES (101, 1, 1, 1), (102, 2, 1, 1), (102, 2, 2, 2);
 
 CREATE TABLE Customers (CustomerId int NOT NULL PRIMARY KEY, Name varchar(40) NOT NULL, Country char(2));
 INSERT INTO Customers VALUES (1, 'Ada', 'GB'), (2, 'Linus', 'FI'), (3, 'Grace', NULL);
