@@ -307,7 +307,7 @@ Public Class Wizard
 
             ' The introduction and the name/value list are drawn only when the handler added at
             ' least one entry.
-            If Me.summaryArgs.h.Count <> 0 Then
+            If Me.summaryArgs.NameValues.Count <> 0 Then
 
                 TextBounds = New Rectangle(172, 115, 315, 32)
                 g.DrawString(summaryArgs.NameValueIntroduction, Me.Font, Brushes.Black, TextBounds, DescriptionStringFormat)
@@ -330,7 +330,7 @@ Public Class Wizard
         Dim width As Integer
         Dim lineHeight As Integer
         Dim maxWidth As Integer = 0
-        Dim dic As IDictionaryEnumerator = DirectCast(summaryArgs.h.GetEnumerator(), IDictionaryEnumerator)
+        Dim dic As IDictionaryEnumerator = summaryArgs.NameValues.GetEnumerator()
         While dic.MoveNext()
             ' calculate the max width required to display name and values
             width = Convert.ToInt32(g.MeasureString(DirectCast(dic.Key, String) & ":", Me.Font, New SizeF(100, 20)).Width)
@@ -341,7 +341,7 @@ Public Class Wizard
 
         lineHeight = Convert.ToInt32(g.MeasureString("|", Me.Font, New SizeF(100, 100)).Height)
         Dim currentY As Integer = 140
-        dic = DirectCast(summaryArgs.h.GetEnumerator(), IDictionaryEnumerator)
+        dic = summaryArgs.NameValues.GetEnumerator()
         While dic.MoveNext()
             g.DrawString(DirectCast(dic.Key, String) & ":", Me.Font, Brushes.Black, 172, currentY)
             ' Keys and values are cast with DirectCast, so non-String entries throw

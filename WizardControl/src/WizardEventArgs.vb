@@ -55,7 +55,7 @@ End Class
 Public Class WizardPageSummaryEventArgs
     Inherits EventArgs
 
-    Public ReadOnly h As New Hashtable
+    Public ReadOnly NameValues As New Hashtable
     Public NameValueIntroduction As String
     Public BackSteps As Integer = 1
 

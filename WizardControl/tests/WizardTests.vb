@@ -139,8 +139,8 @@ Public Class WizardTests
         Wizard.BackButton.PerformClick()
         Summary = Sub(e)
                       e.NameValueIntroduction = "These will be built:"
-                      e.h("Target") = "build.sql"
-                      e.h("Tables") = "2"
+                      e.NameValues("Target") = "build.sql"
+                      e.NameValues("Tables") = "2"
                   End Sub
         ClickNext(1)
         Assert.NotEqual(0, Inked(introduction))
