@@ -1,6 +1,5 @@
 Imports DataSchemaBase
 Imports System.Text
-Imports System.Data.SqlClient
 Imports System.Diagnostics
 
 

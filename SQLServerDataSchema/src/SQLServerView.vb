@@ -1,5 +1,4 @@
 Imports DataSchemaBase
-Imports System.Data.SqlClient
 Imports System.Text
 Imports System.Diagnostics
 
