@@ -44,11 +44,11 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
 
     ' V1 is joined only to require a named protect type. Its name is not selected, so rows are
     ' not told apart by protect type. lower() makes every permission name lowercase.
-    Dim SQL As New String("select user_name(P.UID) AS USERNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE P.ID = OBJECT_ID('%1%') " & _
-                          "  and P.protecttype = V1.number " & _
-                          " and V1.type = 'T' " & _
-                          " and P.action = V2.number " & _
-                          " and V2.type = 'T'")
+    Dim SQL As String = "select user_name(P.UID) AS USERNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE P.ID = OBJECT_ID('%1%') " & _
+                        "  and P.protecttype = V1.number " & _
+                        " and V1.type = 'T' " & _
+                        " and P.action = V2.number " & _
+                        " and V2.type = 'T'"
 
     ' Doubling apostrophes keeps a name such as Order's inside the quoted literal as Order''s.
     SQL = SQL.Replace("%1%", Replace(Table.Name, "'", "''"))
@@ -80,11 +80,11 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
     Dim dbCmd As System.Data.OleDb.OleDbCommand
     Dim dbRdr As System.Data.OleDb.OleDbDataReader
 
-    Dim SQL As New String("select user_name(P.UID) AS USERNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE P.ID = OBJECT_ID('%1%') " & _
-                          "  and P.protecttype = V1.number " & _
-                          " and V1.type = 'T' " & _
-                          " and P.action = V2.number " & _
-                          " and V2.type = 'T'")
+    Dim SQL As String = "select user_name(P.UID) AS USERNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE P.ID = OBJECT_ID('%1%') " & _
+                        "  and P.protecttype = V1.number " & _
+                        " and V1.type = 'T' " & _
+                        " and P.action = V2.number " & _
+                        " and V2.type = 'T'"
 
     SQL = SQL.Replace("%1%", Replace(Proc.Name, "'", "''"))
 
@@ -112,11 +112,11 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
 
     ' This query filters by grantee rather than object and returns every object on which the
     ' named principal has a row in sysprotects.
-    Dim SQL As New String("select isnull(object_name(P.ID), '') AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
-                          "  and P.protecttype = V1.number " & _
-                          " and V1.type = 'T' " & _
-                          " and P.action = V2.number " & _
-                          " and V2.type = 'T'")
+    Dim SQL As String = "select isnull(object_name(P.ID), '') AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
+                        "  and P.protecttype = V1.number " & _
+                        " and V1.type = 'T' " & _
+                        " and P.action = V2.number " & _
+                        " and V2.type = 'T'"
 
     SQL = SQL.Replace("%1%", Replace(UserGroup.Name, "'", "''"))
 
@@ -143,11 +143,11 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
     Dim dbCmd As System.Data.OleDb.OleDbCommand
     Dim dbRdr As System.Data.OleDb.OleDbDataReader
 
-    Dim SQL As New String("select isnull(object_name(P.ID), '') AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
-                          "  and P.protecttype = V1.number " & _
-                          " and V1.type = 'T' " & _
-                          " and P.action = V2.number " & _
-                          " and V2.type = 'T'")
+    Dim SQL As String = "select isnull(object_name(P.ID), '') AS OBJECTNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE user_name(P.UID) = '%1%' " & _
+                        "  and P.protecttype = V1.number " & _
+                        " and V1.type = 'T' " & _
+                        " and P.action = V2.number " & _
+                        " and V2.type = 'T'"
 
     SQL = SQL.Replace("%1%", Replace(User.Name, "'", "''"))
 
@@ -173,11 +173,11 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
     Dim dbCmd As System.Data.OleDb.OleDbCommand
     Dim dbRdr As System.Data.OleDb.OleDbDataReader
 
-    Dim SQL As New String("select user_name(P.UID) AS USERNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE P.ID = OBJECT_ID('%1%') " & _
-                          "  and P.protecttype = V1.number " & _
-                          " and V1.type = 'T' " & _
-                          " and P.action = V2.number " & _
-                          " and V2.type = 'T'")
+    Dim SQL As String = "select user_name(P.UID) AS USERNAME, lower(V2.name) AS PERMISSION from sysprotects P, master.dbo.spt_values V1, master.dbo.spt_values V2 WHERE P.ID = OBJECT_ID('%1%') " & _
+                        "  and P.protecttype = V1.number " & _
+                        " and V1.type = 'T' " & _
+                        " and P.action = V2.number " & _
+                        " and V2.type = 'T'"
 
     SQL = SQL.Replace("%1%", Replace(View.Name, "'", "''"))
 
@@ -491,14 +491,14 @@ Public Class SQLServerFields : Inherits IFieldCollection
 
     ' isnull turns missing values into 'NULL' or 0, so the typed getters below never meet
     ' DBNull.
-    Dim SQL As New String("select distinct Column_name = isnull(c.name, 'NULL'), " & _
-                          "  Type = t.name, " & _
-                          " Length = isnull(c.length, 0) , " & _
-                          "  Prec = isnull(c.prec, 0) , " & _
-                          "  Scale = isnull(c.scale, 0) , " & _
-                          " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
-                          "  from syscolumns c, systypes t " & _
-                          "  where c.id = object_id('%1%') and c.xusertype = t.xusertype")
+    Dim SQL As String = "select distinct Column_name = isnull(c.name, 'NULL'), " & _
+                        "  Type = t.name, " & _
+                        " Length = isnull(c.length, 0) , " & _
+                        "  Prec = isnull(c.prec, 0) , " & _
+                        "  Scale = isnull(c.scale, 0) , " & _
+                        " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
+                        "  from syscolumns c, systypes t " & _
+                        "  where c.id = object_id('%1%') and c.xusertype = t.xusertype"
 
     SQL = SQL.Replace("%1%", Replace(Table.Name, "'", "''"))
     dbCmd = dbConn.CreateCommand
@@ -517,7 +517,6 @@ Public Class SQLServerFields : Inherits IFieldCollection
   End Sub
 
   Public Sub New(ByVal View As SQLServerView, ByVal dbConn As System.Data.OleDb.OleDbConnection)
-    Dim fld As SQLServerField
 
     If dbConn.State <> ConnectionState.Open Then
       dbConn.Open()
@@ -526,14 +525,14 @@ Public Class SQLServerFields : Inherits IFieldCollection
     Dim dbCmd As System.Data.OleDb.OleDbCommand
     Dim dbRdr As System.Data.OleDb.OleDbDataReader
 
-    Dim SQL As New String("select distinct Column_name = isnull(c.name, 'NULL'), " & _
-                          "  Type = isnull(t.name, '') , " & _
-                          " Length = isnull(c.length, 0) , " & _
-                          "  Prec = isnull(c.prec, 0) , " & _
-                          "  Scale = isnull(c.scale, 0) , " & _
-                          " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
-                          "  from syscolumns c, systypes t " & _
-                          "  where c.id = object_id('%1%') and c.xusertype = t.xusertype")
+    Dim SQL As String = "select distinct Column_name = isnull(c.name, 'NULL'), " & _
+                        "  Type = isnull(t.name, '') , " & _
+                        " Length = isnull(c.length, 0) , " & _
+                        "  Prec = isnull(c.prec, 0) , " & _
+                        "  Scale = isnull(c.scale, 0) , " & _
+                        " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
+                        "  from syscolumns c, systypes t " & _
+                        "  where c.id = object_id('%1%') and c.xusertype = t.xusertype"
 
     SQL = SQL.Replace("%1%", Replace(View.Name, "'", "''"))
     dbCmd = dbConn.CreateCommand
@@ -542,8 +541,7 @@ Public Class SQLServerFields : Inherits IFieldCollection
 
     While dbRdr.Read
       With dbRdr
-        fld = New SQLServerField(.GetString(0), .GetString(1), .GetInt16(2), .GetInt16(3), .GetInt32(4), .GetBoolean(5))
-        Me.Add(fld)
+        Me.Add(New SQLServerField(.GetString(0), .GetString(1), .GetInt16(2), .GetInt16(3), .GetInt32(4), .GetBoolean(5)))
       End With
     End While
     dbRdr.Close()
@@ -559,7 +557,7 @@ Public Class SQLServerFields : Inherits IFieldCollection
     ' sysindexes stores the bare index name, so DBName strips the brackets ValidName may have
     ' added. "[My Index]" is searched as "My Index". The table name goes to object_id, which
     ' accepts a bracketed name.
-    Dim SQL As New String("select indid, keycnt from sysindexes where id = object_id('%1%') and name = '%2%'")
+    Dim SQL As String = "select indid, keycnt from sysindexes where id = object_id('%1%') and name = '%2%'"
     SQL = SQL.Replace("%1%", Replace(Index.TableName, "'", "''"))
     SQL = SQL.Replace("%2%", Replace(SQLServerDatasource.DBName(Index.Name), "'", "''"))
 
@@ -589,15 +587,15 @@ Public Class SQLServerFields : Inherits IFieldCollection
     End If
     dbRdr.Close()
 
-    Dim SQL2 As New String("select distinct Column_name = isnull(c.name, 'NULL'), " & _
-                           "  Type = isnull(t.name, '') , " & _
-                           " Length = isnull(c.length, 0) , " & _
-                           "  Prec = isnull(c.prec, 0) , " & _
-                           "  Scale = isnull(c.scale, 0) , " & _
-                           " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
-                           "  from syscolumns c, systypes t " & _
-                           "  where c.id = object_id('%1%') and c.xusertype = t.xusertype " & _
-                           "  and c.name = index_col('%1%', %2%, %3%) ")
+    Dim SQL2 As String = "select distinct Column_name = isnull(c.name, 'NULL'), " & _
+                         "  Type = isnull(t.name, '') , " & _
+                         " Length = isnull(c.length, 0) , " & _
+                         "  Prec = isnull(c.prec, 0) , " & _
+                         "  Scale = isnull(c.scale, 0) , " & _
+                         " Nulls = convert(bit, (isnull(c.status,0) & 8)) " & _
+                         "  from syscolumns c, systypes t " & _
+                         "  where c.id = object_id('%1%') and c.xusertype = t.xusertype " & _
+                         "  and c.name = index_col('%1%', %2%, %3%) "
 
     SQL2 = SQL2.Replace("%1%", Replace(Index.TableName, "'", "''"))
     SQL2 = SQL2.Replace("%2%", indid)
@@ -607,11 +605,8 @@ Public Class SQLServerFields : Inherits IFieldCollection
       dbCmd = dbConn.CreateCommand
 
       For colnum As Integer = 1 To keycnt
-        ' Work on a fresh copy each pass. Replacing %3% in SQL2 itself would leave no
-        ' placeholder for the next column.
-        Dim tempSQL As New String(SQL2)
-        tempSQL = tempSQL.Replace("%3%", colnum.ToString)
-        dbCmd.CommandText = tempSQL
+        ' Replace gives a new string, so SQL2 keeps its %3% placeholder for the next column.
+        dbCmd.CommandText = SQL2.Replace("%3%", colnum.ToString)
 
         dbRdr = dbCmd.ExecuteReader
         ' A key position with no matching column is traced and skipped, so the collection can
@@ -667,12 +662,7 @@ Public Class SQLServerDatasource : Inherits IDataSourceBase
     ' Brackets are removed only when both kinds appear, and then every one of them goes. "[Order
     ' Details]" becomes "Order Details", while "a[b" stays unchanged.
     If NameIn.IndexOf("[") > -1 AndAlso NameIn.IndexOf("]") > -1 Then
-      Dim Str As New String(NameIn)
-
-      Str = Str.Replace("[", "")
-      Str = Str.Replace("]", "")
-
-      Return Str
+      Return NameIn.Replace("[", "").Replace("]", "")
     Else
       Return NameIn
     End If
