@@ -107,9 +107,9 @@ Public Class Form_dbAssWiz
                                 permissionnode.SelectedImageIndex = TreeviewImages.Permissions
                                 For Each p As IPermissionBase In t.Permissions.Values
                                     ' Display text only, in the form
-                                    ' "PermissionName:ObjectName:Granteename". Nothing reads it
+                                    ' "PermissionName:ObjectName:GranteeName". Nothing reads it
                                     ' back.
-                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.Granteename)
+                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.GranteeName)
                                 Next
                             End If
 
@@ -135,7 +135,7 @@ Public Class Form_dbAssWiz
                                 permissionnode.ImageIndex = TreeviewImages.Permissions
                                 permissionnode.SelectedImageIndex = TreeviewImages.Permissions
                                 For Each p As IPermissionBase In proc.Permissions.Values
-                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.Granteename)
+                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.GranteeName)
                                 Next
                             End If
                         Next
@@ -155,7 +155,7 @@ Public Class Form_dbAssWiz
                                 permissionnode.ImageIndex = TreeviewImages.Permissions
                                 permissionnode.SelectedImageIndex = TreeviewImages.Permissions
                                 For Each p As IPermissionBase In u.Permissions.Values
-                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.Granteename)
+                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.GranteeName)
                                 Next
                             End If
                         Next
@@ -177,7 +177,7 @@ Public Class Form_dbAssWiz
                                 permissionnode.ImageIndex = TreeviewImages.Permissions
                                 permissionnode.SelectedImageIndex = TreeviewImages.Permissions
                                 For Each p As IPermissionBase In ug.Permissions.Values
-                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.Granteename)
+                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.GranteeName)
                                 Next
                             End If
                         Next
@@ -206,7 +206,7 @@ Public Class Form_dbAssWiz
                                 permissionnode.ImageIndex = TreeviewImages.Permissions
                                 permissionnode.SelectedImageIndex = TreeviewImages.Permissions
                                 For Each p As IPermissionBase In v.Permissions.Values
-                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.Granteename)
+                                    permissionnode.Nodes.Add(p.PermissionName & ":" & p.ObjectName & ":" & p.GranteeName)
                                 Next
                             End If
                         Next
@@ -265,7 +265,7 @@ Public Class Form_dbAssWiz
                     Dim procNode As TreeNode = TreeView_DBItems.Nodes.Item(nodeOffset)
                     nodeOffset += 1
                     Dim tmpNode As TreeNode
-                    With .Storedprocedures
+                    With .StoredProcedures
                         For Each tmpNode In procNode.Nodes
                             If tmpNode.Checked Then
                                 sw.Write(.Item(tmpNode.Text).DDL)

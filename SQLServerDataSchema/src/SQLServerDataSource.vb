@@ -12,7 +12,7 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
       Return CType(Dictionary(key), IPermissionBase)
     End Get
     Set(ByVal Value As IPermissionBase)
-      Dictionary(Value.ObjectName & ":" & Value.PermissionName & ":" & Value.Granteename) = Value
+      Dictionary(Value.ObjectName & ":" & Value.PermissionName & ":" & Value.GranteeName) = Value
     End Set
   End Property
 
@@ -20,7 +20,7 @@ Public Class SQLServerPermissions : Inherits IPermissionCollection
     ' The key is object:permission:grantee, the same form the Item setter builds. Two rows with
     ' the same object, permission and grantee make the same key, and Dictionary.Add then raises
     ' ArgumentException.
-    Dictionary.Add(Value.ObjectName & ":" & Value.PermissionName & ":" & Value.Granteename, Value)
+    Dictionary.Add(Value.ObjectName & ":" & Value.PermissionName & ":" & Value.GranteeName, Value)
   End Sub
 
   ''' <summary>
@@ -682,7 +682,7 @@ Public Class SQLServerDatasource : Inherits IDataSourceBase
     End Get
   End Property
 
-  Overrides ReadOnly Property Storedprocedures() As IStoredProcedureCollection
+  Overrides ReadOnly Property StoredProcedures() As IStoredProcedureCollection
     Get
       If _StoredProcs Is Nothing Then
         _StoredProcs = New SQLServerStoredProcedures(_dbconn)

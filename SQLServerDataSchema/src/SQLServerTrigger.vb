@@ -10,7 +10,7 @@ Public Class SQLServerTrigger
     Inherits ITriggerbase
 
     Private _Name As String
-    Public Overrides ReadOnly Property name() As String
+    Public Overrides ReadOnly Property Name() As String
         Get
             Return _Name
         End Get
