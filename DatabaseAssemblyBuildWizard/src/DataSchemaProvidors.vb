@@ -11,10 +11,10 @@ Public Class DataSchemaProvidors
 	Implements IConfigurationSectionHandler
 
 	Const SECTION_NAME As String = "dataSchemaProvidors"
-	Const ATTRIBUTE_NAME As String = "dataSchemaProvidor"
+	Const ELEMENT_NAME As String = "dataSchemaProvidor"
 
 	Shared Sub New()
-		Dim x As Object = ConfigurationSettings.GetConfig(SECTION_NAME)
+		ConfigurationSettings.GetConfig(SECTION_NAME)
 	End Sub
 
 
@@ -31,7 +31,7 @@ Public Class DataSchemaProvidors
 			Dim DataSchemaProvidor As DataSchemaProvidor
 
 			For Each currentnode In section.ChildNodes
-				If currentnode.Name = ATTRIBUTE_NAME Then
+				If currentnode.Name = ELEMENT_NAME Then
 					DataSchemaProvidor = New DataSchemaProvidor(currentnode.Attributes("Key").Value, currentnode.Attributes("ImplementingAssembly").Value, currentnode.Attributes("ImplementingClassType").Value)
 					' Entries are keyed by Key, so a repeated Key makes Collection.Add throw
 					' ArgumentException.
