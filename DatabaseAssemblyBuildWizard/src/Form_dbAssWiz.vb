@@ -169,7 +169,7 @@ Public Class Form_dbAssWiz
 
                         For Each ug As DataSchemaBase.IUserGroupBase In .UserGroups.Values
 
-                            Dim tmpusergroup As Object = usergroupNode.Nodes.Add(ug.Name)
+                            Dim tmpusergroup As TreeNode = usergroupNode.Nodes.Add(ug.Name)
                             tmpusergroup.ImageIndex = TreeviewImages.UserGroups
                             tmpusergroup.SelectedImageIndex = TreeviewImages.UserGroups
                             If (ug.Permissions.Count > 0) Then
